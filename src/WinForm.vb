@@ -22,10 +22,10 @@ Public Class WinForm
     MyBase.New()
 
     ' Adding SubKeys If doesn't exist
-    Registry.CurrentUser.CreateSubKey("Software\QuickStarter\Settings")
+    Registry.CurrentUser.CreateSubKey("Software\QuickStarter\Settings").Close()
     ' Both keys are created up front so every later OpenSubKey on them returns a key rather than
     ' Nothing.
-    Registry.CurrentUser.CreateSubKey("Software\QuickStarter\Tree")
+    Registry.CurrentUser.CreateSubKey("Software\QuickStarter\Tree").Close()
 
     ' Reading Data from Registry
     Dim objRegistry As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\QuickStarter\Settings")
@@ -71,16 +71,19 @@ Public Class WinForm
 
     ' Add TreeView to Form Controls
     Me.Controls.Add(TreeView)
+    objRegistry.Close()
 
     ' Reading Tree Data from Registry
     objRegistry = Registry.CurrentUser.OpenSubKey("Software\QuickStarter\Tree")
     ' The tree must be filled before SetNodesState, which looks up each node's key by its path.
     EnumKeys(objRegistry, TreeView.Nodes)
+    objRegistry.Close()
 
     ' Enum and Set Tree State
     Dim SaveTreeState As Long
     objRegistry = Registry.CurrentUser.OpenSubKey("Software\QuickStarter\Settings")
     SaveTreeState = CBool(objRegistry.GetValue("SaveTreeState"))
+    objRegistry.Close()
     If SaveTreeState Then SetNodesState(TreeView.Nodes)
 
     Me.Show()
@@ -104,6 +107,7 @@ Public Class WinForm
       If objRegistry.SubKeyCount <= 0 Then Node.Tag = objRegistry.GetValue("")
       ' The last item in Nodes is the node just added.
       EnumKeys(objRegistry, Nodes.Item(Nodes.Count - 1).Nodes)
+      objRegistry.Close()
     Next Item
   End Sub
 
@@ -117,6 +121,7 @@ Public Class WinForm
       ' Flags are stored as 1 or 0 and read back with CBool.
       If Node.IsExpanded Then objRegistry.SetValue("IsExpanded", 1) Else objRegistry.SetValue("IsExpanded", 0)
       If Node.IsSelected Then objRegistry.SetValue("IsSelected", 1) Else objRegistry.SetValue("IsSelected", 0)
+      objRegistry.Close()
       EnumNodes(Node.Nodes)
     Next
   End Sub
@@ -132,6 +137,7 @@ Public Class WinForm
       IsSelected = CBool(objRegistry.GetValue("IsSelected"))
       ' If several nodes are flagged as selected, the last one visited wins.
       If IsSelected Then TreeView.SelectedNode = Node
+      objRegistry.Close()
       SetNodesState(Node.Nodes)
     Next
   End Sub
@@ -151,6 +157,7 @@ Public Class WinForm
     If Err.Number Then
       MsgBox(Err.Description)
       Me.Close()
+      Exit Sub
     End If
     objShell.Run(TreeView.SelectedNode.Tag, 1)
 
@@ -220,6 +227,7 @@ Public Class WinForm
     Dim WindowMaximized As Long = CLng(objRegistry.GetValue("Maximized"))
     ' Only an exact 1 maximizes the window.
     If WindowMaximized = 1 Then Me.WindowState = FormWindowState.Maximized
+    objRegistry.Close()
 
   End Sub
 
@@ -250,6 +258,7 @@ Public Class WinForm
 
     ' Save Tree State
     Dim SaveTreeState As Long = CBool(objRegistry.GetValue("SaveTreeState"))
+    objRegistry.Close()
     If SaveTreeState Then EnumNodes(TreeView.Nodes)
 
   End Sub
